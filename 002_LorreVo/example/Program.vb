@@ -65,7 +65,7 @@ Module Program
     <STAThread()>
     Function Main(ByVal p_args() As String) As Integer
         If p_args.Length < 2 Then
-            Console.Error.WriteLine("usage: LorreVoExample check|haslicence <setup.ini>")
+            Console.Error.WriteLine("usage: LorreVoExample check|patch|haslicence <setup.ini>")
             Return 2
         End If
         m_setup = p_args(1)
@@ -75,6 +75,30 @@ Module Program
         Select Case p_args(0)
             Case "check"
                 Console.WriteLine("IsSomePatchActionRequired: " & LorreVo.ServerPatching.IsSomePatchActionRequired(gd).ToString)
+            Case "patch"
+                If LorreVo.ServerPatching.IsSomePatchActionRequired(gd) Then
+                    Console.WriteLine("CheckAndExecuteServerPatching: " & LorreVo.ServerPatching.CheckAndExecuteServerPatching(gd).ToString)
+                Else
+                    Console.WriteLine("IsSomePatchActionRequired: False")
+                End If
+                With gd.Patching
+                    Console.WriteLine("HasUpdatedGiserver: " & .HasUpdatedGiserver.ToString & ", HasStoredGidesk: " & .HasStoredGidesk.ToString & _
+                                      ", IsServerPatchRequired: " & .IsServerPatchRequired.ToString & ", IsGiDeskPatchToStoreRequired: " & .IsGiDeskPatchToStoreRequired.ToString)
+                    Console.WriteLine("m_RequestNewSelect: " & LorreVo.ServerPatching.m_RequestNewSelect.ToString)
+                    Console.WriteLine("ServerPatchesApplied: " & String.Join(", ", .ServerPatchesApplied.Keys))
+                End With
+                Console.WriteLine("gisrootLocalpath: " & gd.Paths.gisrootLocalpath)
+                Dim t_folders As New List(Of String)
+                t_folders.Add(GistServer.ServerFolder(gd))
+                If gd.Modes.UseLocalInstaller Then
+                    For Each t_installation As Structures.s__Installation_SiglaIni In gd.ActiveGIS.Installazioni.Values
+                        t_folders.Add(t_installation.GiSLocal.GisRootPath)
+                    Next
+                End If
+                For Each t_folder As String In t_folders.Distinct
+                    Dim t_commands As String = IO.Path.Combine(t_folder, "commands.log")
+                    If IO.File.Exists(t_commands) Then Console.Write("--- " & t_commands & ":" & vbLf & IO.File.ReadAllText(t_commands))
+                Next
             Case "haslicence"
                 Console.WriteLine("RuntimeLicV3Exist: " & LorreVo.AcuLicense.RuntimeLicV3Exist(gd).ToString)
             Case Else

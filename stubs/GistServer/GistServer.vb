@@ -8,9 +8,12 @@ Imports System.IO
 
 Namespace GistCore
 
-    Friend Module GistServer
+    Public Module GistServer
 
-        Friend Function ServerFolder(ByVal p_GlobalData As GlobalData) As String
+        ''' <summary>
+        ''' The folder that stands for the server.
+        ''' </summary>
+        Public Function ServerFolder(ByVal p_GlobalData As GlobalData) As String
             If p_GlobalData.Modes.UseLocalInstaller Then Return p_GlobalData.Paths.gisrootLocalpath
             Dim t_root As String = Environment.GetEnvironmentVariable("GISTSERVER_ROOT")
             Return Path.Combine(If(t_root, Path.GetTempPath()), p_GlobalData.UIforms.NomeIpServer)
