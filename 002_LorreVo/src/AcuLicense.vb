@@ -392,9 +392,9 @@ Public Module AcuLicense
 
             ' A match anywhere past the first character counts. For example, "C:\acu920\bin"
             ' contains "920" at index 4, so the empty wrun32.alc.alias marker is written.
-            ' RuntimeLicV3Exist looks for that marker on 9.0 and 9.2. It is written after any exit
-            ' code, including a non-zero one.
-            If (m_AcuInsDir.IndexOf("900") > 0) Or (m_AcuInsDir.IndexOf("920") > 0) Then
+            ' RuntimeLicV3Exist looks for that marker on 9.0 and 9.2. It is written only when the
+            ' activator succeeded.
+            If p_result And ((m_AcuInsDir.IndexOf("900") > 0) Or (m_AcuInsDir.IndexOf("920") > 0)) Then
                 ' CreateText creates or truncates the file, and Close releases the handle at once,
                 ' so the file stays empty and is not left locked.
                 System.IO.File.CreateText(System.IO.Path.Combine(m_AcuInsDir, "wrun32.alc.alias")).Close()
