@@ -65,7 +65,7 @@ Module Program
     <STAThread()>
     Function Main(ByVal p_args() As String) As Integer
         If p_args.Length < 2 Then
-            Console.Error.WriteLine("usage: LorreVoExample check|patch|haslicence <setup.ini>")
+            Console.Error.WriteLine("usage: LorreVoExample check|patch|haslicence <setup.ini>, licence <setup.ini> AcuConnect|AcuRuntimeMN")
             Return 2
         End If
         m_setup = p_args(1)
@@ -99,6 +99,13 @@ Module Program
                     Dim t_commands As String = IO.Path.Combine(t_folder, "commands.log")
                     If IO.File.Exists(t_commands) Then Console.Write("--- " & t_commands & ":" & vbLf & IO.File.ReadAllText(t_commands))
                 Next
+            Case "licence"
+                ' The setup installs the activator in the product's bin folder, under the name the module looks for.
+                Dim t_type As CysavexTypeLib.Enums.e__AcuProductLicType = [Enum].Parse(GetType(CysavexTypeLib.Enums.e__AcuProductLicType), p_args(2))
+                Dim t_bin As String = IO.Path.Combine(If(t_type = CysavexTypeLib.Enums.e__AcuProductLicType.AcuConnect, gd.UpdatingCOBOL.AcuConnectDir, gd.UpdatingCOBOL.AcuRunDir), "bin")
+                IO.File.Copy(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Activator.exe"), IO.Path.Combine(t_bin, "Activator.exe "), True)
+                Console.WriteLine("ActivatorX: " & LorreVo.AcuLicense.ActivatorX(gd, t_type).ToString)
+                Console.WriteLine(t_bin & ": " & String.Join(", ", IO.Directory.GetFiles(t_bin).Select(Function(t_file) """" & IO.Path.GetFileName(t_file) & """")))
             Case "haslicence"
                 Console.WriteLine("RuntimeLicV3Exist: " & LorreVo.AcuLicense.RuntimeLicV3Exist(gd).ToString)
             Case Else
