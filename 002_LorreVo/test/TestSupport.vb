@@ -1,4 +1,5 @@
 Imports System.Runtime.InteropServices
+Imports System.Windows.Forms
 
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
@@ -103,6 +104,60 @@ Public Module TestSupport
             p_log = LogSince(t_start)
             Return t_child.ExitCode
         End Using
+    End Function
+
+    Private Function AllControls(ByVal p_parent As Control) As IEnumerable(Of Control)
+        Return p_parent.Controls.Cast(Of Control).SelectMany(Function(t_child) {t_child}.Concat(AllControls(t_child)))
+    End Function
+
+    ''' <summary>
+    ''' Runs p_action on this thread while p_steps drive the forms it shows: each step gets the form
+    ''' on top, returns False while that is not its form, else acts on it as the user would. After 30
+    ''' seconds the open forms are disposed, so that a test never hangs.
+    ''' </summary>
+    Public Sub Drive(ByVal p_action As Action, ByVal ParamArray p_steps() As Func(Of Form, Boolean))
+        Dim t_next As Integer = 0
+        Dim t_deadline As DateTime = DateTime.Now.AddSeconds(30)
+        Using t_timer As New Timer With {.Interval = 200}
+            AddHandler t_timer.Tick, Sub()
+                                         Dim t_forms As Form() = Application.OpenForms.Cast(Of Form).ToArray
+                                         If DateTime.Now > t_deadline Then Array.ForEach(t_forms, Sub(t_form) t_form.Dispose())
+                                         If t_next >= p_steps.Length OrElse t_forms.Length = 0 Then Return
+                                         t_next += 1
+                                         If Not p_steps(t_next - 1)(t_forms.Last) Then t_next -= 1
+                                     End Sub
+            t_timer.Start()
+            p_action()
+        End Using
+        Assert.Equal(p_steps.Length, t_next)
+    End Sub
+
+    ''' <summary>
+    ''' Clicks the button once the current step is over, so that the dialogs it opens get driven too.
+    ''' </summary>
+    Public Function Click(ByVal p_form As Form, ByVal p_text As String) As Boolean
+        Dim t_button As Button = AllControls(p_form).OfType(Of Button).First(Function(t_each) t_each.Text = p_text)
+        p_form.BeginInvoke(New Action(AddressOf t_button.PerformClick))
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' The text of a message box; Nothing for any other form.
+    ''' </summary>
+    Public Function MessageText(ByVal p_form As Form) As String
+        Dim t_text As Reflection.FieldInfo = p_form.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        Return If(t_text Is Nothing, Nothing, CStr(t_text.GetValue(p_form)))
+    End Function
+
+    ''' <summary>
+    ''' In a file dialog: gives its file type in p_filetype and picks p_path.
+    ''' </summary>
+    Public Function PickFile(ByVal p_form As Form, ByVal p_path As String, ByRef p_filetype As String) As Boolean
+        Dim t_boxes As ComboBox() = AllControls(p_form).OfType(Of ComboBox).ToArray
+        If t_boxes.Length = 0 Then Return False
+        p_filetype = t_boxes.First(Function(t_box) t_box.DropDownStyle = ComboBoxStyle.DropDownList).Text
+        t_boxes.First(Function(t_box) t_box.DropDownStyle = ComboBoxStyle.DropDown).Text = p_path
+        Return Click(p_form, "Open")
     End Function
 
 End Module
