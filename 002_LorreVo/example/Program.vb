@@ -62,10 +62,23 @@ Module Program
         Return gd
     End Function
 
+    ''' <summary>
+    ''' Asks IsSomePatchActionRequired while frm_Wait is shown.
+    ''' </summary>
+    Private Function IsSomePatchActionRequired(ByVal gd As GlobalData) As Boolean
+        Using t_wait As New LorreVo.frm_Wait
+            t_wait.Controls("txt_InfoRem").Text = "Ricerca aggiornamenti ..."
+            t_wait.Show()
+            t_wait.Refresh()
+            Windows.Forms.Application.DoEvents()
+            Return LorreVo.ServerPatching.IsSomePatchActionRequired(gd)
+        End Using
+    End Function
+
     <STAThread()>
     Function Main(ByVal p_args() As String) As Integer
         If p_args.Length < 2 Then
-            Console.Error.WriteLine("usage: LorreVoExample check|patch|haslicence <setup.ini>, licence <setup.ini> AcuConnect|AcuRuntimeMN")
+            Console.Error.WriteLine("usage: LorreVoExample check|patch|server|haslicence <setup.ini>, licence <setup.ini> AcuConnect|AcuRuntimeMN")
             Return 2
         End If
         m_setup = p_args(1)
@@ -74,10 +87,19 @@ Module Program
 
         Select Case p_args(0)
             Case "check"
-                Console.WriteLine("IsSomePatchActionRequired: " & LorreVo.ServerPatching.IsSomePatchActionRequired(gd).ToString)
+                Console.WriteLine("IsSomePatchActionRequired: " & IsSomePatchActionRequired(gd).ToString)
             Case "patch"
-                If LorreVo.ServerPatching.IsSomePatchActionRequired(gd) Then
-                    Console.WriteLine("CheckAndExecuteServerPatching: " & LorreVo.ServerPatching.CheckAndExecuteServerPatching(gd).ToString)
+                If IsSomePatchActionRequired(gd) Then
+                    Using t_progress As New LorreVo.frm_Server
+                        t_progress.Controls("lbl_Pacco").Text = gd.Product.PackProdottoAttivo.DirProdotto
+                        t_progress.Controls("lbl_Archivio").Text = "Aggiornamento del server " & gd.UIforms.NomeIpServer
+                        CType(t_progress.Controls("pbar_ServerProgress"), Windows.Forms.ProgressBar).Value = 50
+                        CType(t_progress.Controls("pbar_Archive"), Windows.Forms.ProgressBar).Style = Windows.Forms.ProgressBarStyle.Marquee
+                        t_progress.Show()
+                        t_progress.Refresh()
+                        Windows.Forms.Application.DoEvents()
+                        Console.WriteLine("CheckAndExecuteServerPatching: " & LorreVo.ServerPatching.CheckAndExecuteServerPatching(gd).ToString)
+                    End Using
                 Else
                     Console.WriteLine("IsSomePatchActionRequired: False")
                 End If
@@ -106,6 +128,9 @@ Module Program
                 IO.File.Copy(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Activator.exe"), IO.Path.Combine(t_bin, "Activator.exe "), True)
                 Console.WriteLine("ActivatorX: " & LorreVo.AcuLicense.ActivatorX(gd, t_type).ToString)
                 Console.WriteLine(t_bin & ": " & String.Join(", ", IO.Directory.GetFiles(t_bin).Select(Function(t_file) """" & IO.Path.GetFileName(t_file) & """")))
+            Case "server"
+                gd.UIforms.NomeIpServer = LorreVo.ServerInstaller.SelectServer("GIS - Selezione del server", Names("Servers"))
+                Console.WriteLine("NomeIpServer: " & gd.UIforms.NomeIpServer)
             Case "haslicence"
                 Console.WriteLine("RuntimeLicV3Exist: " & LorreVo.AcuLicense.RuntimeLicV3Exist(gd).ToString)
             Case Else
@@ -114,6 +139,7 @@ Module Program
         End Select
 
         Console.WriteLine("--- GistCore log (" & Logging.LogFile & "):")
+        If Not IO.File.Exists(Logging.LogFile) Then Return 0
         Using t_log As New IO.StreamReader(Logging.LogFile)
             t_log.BaseStream.Seek(t_logstart, IO.SeekOrigin.Begin)
             Console.Write(t_log.ReadToEnd)
