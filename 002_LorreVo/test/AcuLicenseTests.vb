@@ -163,12 +163,4 @@ Public Class AcuLicenseTests
         Assert.True(t_closed > 0)
     End Sub
 
-    ''' <summary>
-    ''' Stores p_value in p_target; True, so that it chains in a step.
-    ''' </summary>
-    Private Shared Function Record(Of T)(ByRef p_target As T, ByVal p_value As T) As Boolean
-        p_target = p_value
-        Return True
-    End Function
-
 End Class

@@ -136,7 +136,7 @@ Public Module TestSupport
     ''' Clicks the button once the current step is over, so that the dialogs it opens get driven too.
     ''' </summary>
     Public Function Click(ByVal p_form As Form, ByVal p_text As String) As Boolean
-        Dim t_button As Button = AllControls(p_form).OfType(Of Button).First(Function(t_each) t_each.Text = p_text)
+        Dim t_button As Button = AllControls(p_form).OfType(Of Button).First(Function(t_each) t_each.Text = p_text OrElse t_each.Name = p_text)
         p_form.BeginInvoke(New Action(AddressOf t_button.PerformClick))
         Return True
     End Function
@@ -158,6 +158,14 @@ Public Module TestSupport
         p_filetype = t_boxes.First(Function(t_box) t_box.DropDownStyle = ComboBoxStyle.DropDownList).Text
         t_boxes.First(Function(t_box) t_box.DropDownStyle = ComboBoxStyle.DropDown).Text = p_path
         Return Click(p_form, "Open")
+    End Function
+
+    ''' <summary>
+    ''' Stores p_value in p_target; True, so that it chains in a step.
+    ''' </summary>
+    Public Function Record(Of T)(ByRef p_target As T, ByVal p_value As T) As Boolean
+        p_target = p_value
+        Return True
     End Function
 
 End Module
