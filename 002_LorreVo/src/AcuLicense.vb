@@ -199,6 +199,9 @@ Public Module AcuLicense
 
                         .ActiveControl = .txt_ACODPROD
                         .ShowDialog()
+                        ' Under Mono each MsgBox shown from the handlers stays owned by this form. Disposing
+                        ' them now keeps the form's finalizer from laying it out after GDI+ has shut down.
+                        For Each t_owned As System.Windows.Forms.Form In .OwnedForms : t_owned.Dispose() : Next
                     End With
             End Select
 

@@ -92,9 +92,10 @@ Public Class AcuLicenseTests
         Dim t_alias As String = Path.Combine(gd.UpdatingCOBOL.AcuRunBinDir, "wrun32.alc.alias")
         Dim t_shown, t_message, t_filetype As String
         Dim t_result As Boolean
+        Dim t_form As Form = Nothing
 
         Drive(Sub() t_result = AcuLicense.ActivatorX(gd, Enums.e__AcuProductLicType.AcuRuntimeMN),
-              Function(f) LicenceForm(f) AndAlso Record(t_shown, Field(f, "txt_ACODPROD").Text & "|" & Field(f, "txt_AKEYATT").Text) AndAlso _
+              Function(f) LicenceForm(f) AndAlso Record(t_form, f) AndAlso Record(t_shown, Field(f, "txt_ACODPROD").Text & "|" & Field(f, "txt_AKEYATT").Text) AndAlso _
                           Record(Field(f, "txt_ACODPROD").Text, " ") AndAlso Click(f, "&Crea licenza"),
               Function(f) MessageText(f) IsNot Nothing AndAlso Record(t_message, MessageText(f)) AndAlso Click(f, "OK"),
               Function(f) LicenceForm(f) AndAlso Record(Field(f, "txt_ACODPROD").Text, "RT9") AndAlso Record(Field(f, "txt_AKEYATT").Text, "K9") AndAlso Click(f, "&Crea licenza"),
@@ -104,6 +105,8 @@ Public Class AcuLicenseTests
         Assert.True(t_result)
         Assert.Equal("RT9|K9", t_shown)
         Assert.Equal("Valori non validi", t_message)
+        ' A message box left owned by the form ends the process in its finalizer, after GDI+ is gone.
+        Assert.Empty(t_form.OwnedForms)
         Assert.Equal("Licenza Runtime ", t_filetype)
         Assert.Equal("licence", File.ReadAllText(Path.Combine(gd.UpdatingCOBOL.AcuRunBinDir, "wrun32.alc")))
         Assert.Equal(0, New FileInfo(t_alias).Length)
