@@ -246,6 +246,9 @@ public static string Query_SAT( string p_satdatpath )
 							break;
 						}
 					} while( true );
+					if ( _ci_count >= 256 ) {// settings full: stop reading, as for a header
+						break;
+					}
 					continue;
 				}
 				//any other info: it is a log line....

@@ -1,5 +1,6 @@
 using System;
 using System.IO;
+using System.Linq;
 using GiSystemInfo;
 using Xunit;
 
@@ -59,6 +60,17 @@ public class AppInfoTests : IDisposable
 		string sat = Write("sat.txt", "log one\n[SERVER_AT_1]\nHost=at01\n[END_SERVER_AT]\n\n  log two  \n[server_at_2]\nQueue=5\n");
 
 		Assert.Equal("[SERVER_AT_1]\nHost=at01\n[server_at_2]\nQueue=5\n\n[SERVER_AT_LOG]\nlog one\nlog two\n\n[END_SERVER_AT_LOG]\n", AppInfo.Query_SAT(sat));
+	}
+
+	[Fact]
+	public void Query_SAT_StopsReadingWhenTheSettingsAreFull()
+	{
+		string sat = Write("sat.txt", "[SERVER_AT_1]\n" + string.Concat(Enumerable.Range(0, 255).Select(i => "Key" + i + "=v\n")) + "[END_SERVER_AT]\n[SERVER_AT_2]\nQueue=5\nlog after\n");
+
+		string result = AppInfo.Query_SAT(sat);
+		Assert.StartsWith("[SERVER_AT_1]\nKey0=v\n", result);
+		Assert.EndsWith("\nKey254=v\n\n[SERVER_AT_LOG]\n\n[END_SERVER_AT_LOG]\n", result);
+		Assert.True(File.Exists(sat));
 	}
 
 	[Fact]
