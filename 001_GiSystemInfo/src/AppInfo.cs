@@ -28,8 +28,8 @@ public static string Query_ID( string p_idpath )
 			_idvalue = reader.ReadString(); 
 			reader.Close();
 		}
-		catch ( Exception e ) // if errors found, return error message
-		{ throw( new IOException( e.Message ) ); }
+		catch ( Exception e ) // if errors found, close the file and return error message
+		{ if ( reader != null ) { reader.Close(); } throw( new IOException( e.Message ) ); }
 
 		_result += "\n";// line separator
 
