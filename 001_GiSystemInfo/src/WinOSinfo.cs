@@ -64,8 +64,9 @@ public static string Query_OSINFO()
 		}
 	}
 	catch ( Exception e )
-	{ //if any error occurs, keep the message
+	{ //if any error occurs, add the message
 		_oserrormessage = e.Message;
+		_result += "ErrorMessage=" + _oserrormessage; _result += "\n";
 	}
 	return( _result );
 }

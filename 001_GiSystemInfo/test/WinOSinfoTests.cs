@@ -98,6 +98,6 @@ public class WinOSinfoTests : IDisposable
 
 		Environment.SetEnvironmentVariable("WMI_DATA_FILE", null);
 		Assert.StartsWith("[DISKDRIVE]\nErrorMessage=", WinOSinfo.Query_DiskDrive());
-		Assert.Equal("[INFO]\n", WinOSinfo.Query_OSINFO());
+		Assert.StartsWith("[INFO]\nErrorMessage=", WinOSinfo.Query_OSINFO());
 	}
 }
