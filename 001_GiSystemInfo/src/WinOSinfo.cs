@@ -528,10 +528,10 @@ public static string Query_NetworkAdapter()
 		{
 			if( m != null && m["Caption"] != null && m["AdapterType"] != null )
 			{
-				_count += 1;
 				_eth_caption = m["Caption"].ToString();
 				if ( m["AdapterType"].ToString().IndexOf("Ethernet") >= 0 )
 				{
+					_count += 1;
 					_eth_speed = Convert.ToUInt64(m["Speed"]);
 
 					_result += "[" + EntryPrefix + "NETWORKADAPTER_" + _count.ToString() + "]"; 

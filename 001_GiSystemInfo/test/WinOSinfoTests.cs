@@ -87,7 +87,7 @@ public class WinOSinfoTests : IDisposable
 			"[Win32_NetworkAdapter]\nCaption=No type\n" +
 			"[Win32_NetworkAdapter]\nCaption=Eth1\nAdapterType=Ethernet 802.3\nSpeed=100\n");
 
-		Assert.Equal("[NETWORKADAPTER_2]\nCaption=Eth1\nSpeed=100\n", WinOSinfo.Query_NetworkAdapter());
+		Assert.Equal("[NETWORKADAPTER_1]\nCaption=Eth1\nSpeed=100\n", WinOSinfo.Query_NetworkAdapter());
 	}
 
 	[Fact]
