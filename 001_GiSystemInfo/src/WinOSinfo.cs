@@ -477,7 +477,6 @@ public static string Query_VideoController()
 	try
 	{
 		string _disp_caption = string.Empty;
-		Rectangle screenBound = System.Windows.Forms.SystemInformation.VirtualScreen;
 
 		int _count = 0;// objects counter
 		ManagementObjectSearcher s = new ManagementObjectSearcher( new System.Management.SelectQuery( "SELECT * FROM Win32_VideoController" ) );
@@ -492,9 +491,9 @@ public static string Query_VideoController()
 				_result += "\n";
 				_result += "Caption=" + _disp_caption; 
 				_result += "\n";
-				_result += "Hres=" + screenBound.Width.ToString(); 
+				_result += "Hres=" + Convert.ToUInt32(m["CurrentHorizontalResolution"]).ToString(); 
 				_result += "\n";
-				_result += "Vres=" + screenBound.Height.ToString(); 
+				_result += "Vres=" + Convert.ToUInt32(m["CurrentVerticalResolution"]).ToString(); 
 				_result += "\n";
 			}
 		}

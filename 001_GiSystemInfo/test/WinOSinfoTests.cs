@@ -65,7 +65,7 @@ public class WinOSinfoTests : IDisposable
 			"[Win32_DiskDrive]\nCaption=Disk 1\nInterfaceType=SCSI\nSize=536870912000\n" +
 			"[Win32_DiskDrive]\nCaption=Disk 2\nInterfaceType=IDE\nSize=1073741824\n" +
 			"[Win32_LogicalDisk]\nCaption=C:\nDriveType=3\nFreeSpace=10737418240\nSize=53687091200\n" +
-			"[Win32_VideoController]\nCaption=Display\n" +
+			"[Win32_VideoController]\nCaption=Display\nCurrentHorizontalResolution=1920\nCurrentVerticalResolution=1080\n" +
 			"[Win32_NetworkAdapter]\nCaption=Eth0\nAdapterType=Ethernet 802.3\nSpeed=1000000000\n");
 
 		Assert.Equal("[INFO]\nInstallDate=20240115\nTotalVisibleMemorySizeMB=2048\n", WinOSinfo.Query_OSINFO());
@@ -75,8 +75,7 @@ public class WinOSinfoTests : IDisposable
 		Assert.Equal("[MEMORY_1]\nEndingAddressMB=8192\n", WinOSinfo.Query_Memory());
 		Assert.Equal("[DISKDRIVE_1]\nCaption=Disk 1\nInterfaceType=SCSI\nSizeGB=500\n[DISKDRIVE_2]\nCaption=Disk 2\nInterfaceType=IDE\nSizeGB=1\n", WinOSinfo.Query_DiskDrive());
 		Assert.Equal("[LOGICALDISK_1]\nCaption=C:\nDriveType=3\nFreeSpaceGB=10\nSizeGB=50\n", WinOSinfo.Query_LogicalDisk());
-		System.Drawing.Rectangle screen = System.Windows.Forms.SystemInformation.VirtualScreen;
-		Assert.Equal("[VIDEOCONTROLLER_1]\nCaption=Display\nHres=" + screen.Width + "\nVres=" + screen.Height + "\n", WinOSinfo.Query_VideoController());
+		Assert.Equal("[VIDEOCONTROLLER_1]\nCaption=Display\nHres=1920\nVres=1080\n", WinOSinfo.Query_VideoController());
 		Assert.Equal("[NETWORKADAPTER_1]\nCaption=Eth0\nSpeed=1000000000\n", WinOSinfo.Query_NetworkAdapter());
 	}
 
