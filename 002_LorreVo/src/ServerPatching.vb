@@ -76,11 +76,11 @@ Public Module ServerPatching
 
             If p_GlobalData.GistSettings.MultInstaller.IsOn And p_GlobalData.GistSettings.MultInstaller.IsFirstRun = False Then
                 'facciamo finta che la patch sia installata, anche se l'utente ha cambiato la sigla
-                p_GlobalData.Patching.ServerPatchesApplied.Add(p_GlobalData.GistSettings.MultInstaller.LastPatchedServer, True)
+                p_GlobalData.Patching.ServerPatchesApplied(p_GlobalData.GistSettings.MultInstaller.LastPatchedServer) = True
                 GistCore.Logging.Writelog("aggiunge precedente server multinstaller: " + p_GlobalData.GistSettings.MultInstaller.LastPatchedServer)
                 If p_GlobalData.Modes.UseLocalInstaller And p_GlobalData.Patching.ServerPatchesApplied.ContainsKey("(LOCALE: solo per questo pc)" + "giserver") = False Then
-                    p_GlobalData.Patching.ServerPatchesApplied.Add("(LOCALE: solo per questo pc)" + "GiDesk", True)
-                    p_GlobalData.Patching.ServerPatchesApplied.Add("(LOCALE: solo per questo pc)" + "giserver", True)
+                    p_GlobalData.Patching.ServerPatchesApplied("(LOCALE: solo per questo pc)" + "GiDesk") = True
+                    p_GlobalData.Patching.ServerPatchesApplied("(LOCALE: solo per questo pc)" + "giserver") = True
                     GistCore.Logging.Writelog("aggiunge precedente (local): " + "(LOCALE: solo per questo pc)")
                 End If
 

@@ -100,6 +100,8 @@ Public Class PatchCheckTests
             gd.GistSettings.MultInstaller.LastPatchedServer = t_last
             Assert.False(ServerPatching.IsSomePatchActionRequired(gd))
             Assert.True(gd.Patching.ServerPatchesApplied.ContainsKey(k__local & "giserver"))
+            ' A second pass in the same process finds the keys already there.
+            Drive(Sub() Assert.False(ServerPatching.IsSomePatchActionRequired(gd)))
         Next
     End Sub
 
