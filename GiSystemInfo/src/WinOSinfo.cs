@@ -1,7 +1,5 @@
 using System;
 using System.IO;
-using System.Drawing;
-using System.Windows.Forms;
 using System.Management;
 using System.Reflection;// to retrieve INI-STYLE file (and informations) version
 using Microsoft.Win32;
