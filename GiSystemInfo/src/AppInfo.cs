@@ -140,12 +140,11 @@ public static string Query_SYSINST( string p_sysinfoinstdatpath )
             _result += "\n";
             _stream_reader.Close();
 		}
-		catch ( Exception e ) // if errors found, drop the file
+		catch ( Exception ) // if errors found, drop the file
 		{
 			if ( File.Exists( p_sysinfoinstdatpath ) ) {
 				File.Delete( p_sysinfoinstdatpath );
 			}
-			string _mess = e.Message;
 		}
 
 		return( _result );
@@ -181,12 +180,11 @@ public static string Query_GPI( string p_servergpidatpath )
             _result += "\n";
             _stream_reader.Close();
 		}
-		catch ( Exception e ) // if errors found, drop the file
+		catch ( Exception ) // if errors found, drop the file
 		{
 			if ( File.Exists( p_servergpidatpath ) ) {
 				File.Delete( p_servergpidatpath );
 			}
-			string _mess = e.Message;
 		}
 
 		return( _result );
@@ -325,10 +323,8 @@ public static string Query_SAT( string p_satdatpath )
 			}
 			return( Size );
 		}
-		catch ( Exception e )
+		catch ( Exception )
 		{ //if any error occurs, return zero
-			string _mess = e.Message;
-			_mess = string.Empty;
 			return( 0 );
 		}
 	}

@@ -29,8 +29,6 @@ public static string GetProductVersion()
 public static string Query_OSINFO()
 {
 	string _result = string.Empty;
-	string _oserrormessage = string.Empty;
-	string _objectvalue = string.Empty;
 
 	_result += "[" + EntryPrefix + "INFO]"; _result += "\n";
 
@@ -63,8 +61,7 @@ public static string Query_OSINFO()
 	}
 	catch ( Exception e )
 	{ //if any error occurs, add the message
-		_oserrormessage = e.Message;
-		_result += "ErrorMessage=" + _oserrormessage; _result += "\n";
+		_result += "ErrorMessage=" + e.Message; _result += "\n";
 	}
 	return( _result );
 }
@@ -225,7 +222,7 @@ public static string Query_BIOS()
 				_result += "\n";
 				_result += "Caption=" + _biosCaption; 
 				_result += "\n";
-				_result += "ReleaseDate=" + _biosReleaseDate.ToString(); 
+				_result += "ReleaseDate=" + _biosReleaseDate; 
 				_result += "\n";
 			}
 		}
@@ -278,14 +275,14 @@ public static string Query_Processor()
 				{
 					_procNumberOfCores = Convert.ToUInt32(m["NumberOfCores"]);
 				}
-				catch ( Exception e )
+				catch ( Exception )
 				{ _procNumberOfCores = 1; }
 
 				try
 				{
 					_procNumberOfLogicalProcessors = Convert.ToUInt32(m["NumberOfLogicalProcessors"]);
 				}
-				catch ( Exception e )
+				catch ( Exception )
 				{ _procNumberOfLogicalProcessors = 1; }
 
 
@@ -332,7 +329,6 @@ public static string Query_Memory()
 
 	try
 	{
-		string _procCaption = string.Empty;
 		ulong _procTotalPhysicalMemory;
 
 	    int _count = 0;// objects counter
@@ -342,7 +338,6 @@ public static string Query_Memory()
 			if( m != null && m["Caption"] != null )
 			{
 				_count += 1;
-				_procCaption = m["Caption"].ToString();
 				_procTotalPhysicalMemory = Convert.ToUInt64(m["TotalPhysicalMemory"]);
 				_procTotalPhysicalMemory = ( _procTotalPhysicalMemory / (1024*1024) );
 
