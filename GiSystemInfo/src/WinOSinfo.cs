@@ -329,7 +329,7 @@ public static string Query_Memory()
 
 	try
 	{
-		ulong _procTotalPhysicalMemory;
+		ulong _totalPhysicalMemory;
 
 	    int _count = 0;// objects counter
 		ManagementObjectSearcher s = new ManagementObjectSearcher( new System.Management.SelectQuery( "SELECT * FROM Win32_ComputerSystem" ) );
@@ -338,12 +338,12 @@ public static string Query_Memory()
 			if( m != null && m["Caption"] != null )
 			{
 				_count += 1;
-				_procTotalPhysicalMemory = Convert.ToUInt64(m["TotalPhysicalMemory"]);
-				_procTotalPhysicalMemory = ( _procTotalPhysicalMemory / (1024*1024) );
+				_totalPhysicalMemory = Convert.ToUInt64(m["TotalPhysicalMemory"]);
+				_totalPhysicalMemory = ( _totalPhysicalMemory / (1024*1024) );
 
 				_result += "[" + EntryPrefix + "MEMORY_" + _count.ToString() + "]"; 
 				_result += "\n";
-				_result += "EndingAddressMB=" + _procTotalPhysicalMemory.ToString(); 
+				_result += "EndingAddressMB=" + _totalPhysicalMemory.ToString(); 
 				_result += "\n";
 			}
 		}
