@@ -38,7 +38,7 @@ Public Module ServerPatching
                 .OSserverNeedsToReboot = False
             End With
 
-            Dim t_serverdictionary As IDictionaryEnumerator
+            Dim t_packdictionary As IDictionaryEnumerator
 
             '(assert)
             If p_GlobalData.ActiveGIS.GisLayout = GisTypeLib.Enums.e__GisLayout.SlaveOnMaster _
@@ -126,10 +126,10 @@ Public Module ServerPatching
 
             ' Packs are walked in the dictionary's enumeration order. The first GistAppli pack
             ' with patches ends the search, and later packs are not checked.
-            t_serverdictionary = p_GlobalData.Product.ProductPacks.GetEnumerator
+            t_packdictionary = p_GlobalData.Product.ProductPacks.GetEnumerator
 
-            Do While t_serverdictionary.MoveNext
-                Dim t_productpack As GisTypeLib.Structures.s__ProductPacking = t_serverdictionary.Value
+            Do While t_packdictionary.MoveNext
+                Dim t_productpack As GisTypeLib.Structures.s__ProductPacking = t_packdictionary.Value
 
                 ' Set before the helpers run, because both helpers and the later patching steps
                 ' read the active pack rather than a parameter.
@@ -444,12 +444,12 @@ Public Module ServerPatching
             ' installation's root.
             Dim t_gisrootlocalpath As String = p_globaldata.Paths.gisrootLocalpath
 
-            Dim serverdictionary As IDictionaryEnumerator = p_globaldata.ActiveGIS.Installazioni.GetEnumerator
-            Do While serverdictionary.MoveNext
+            Dim installationdictionary As IDictionaryEnumerator = p_globaldata.ActiveGIS.Installazioni.GetEnumerator
+            Do While installationdictionary.MoveNext
                 frm_Info.Activate()
                 frm_Info.Refresh()
 
-                Dim loSigLocal As GisTypeLib.Structures.s__Installation_SiglaIni = serverdictionary.Value
+                Dim loSigLocal As GisTypeLib.Structures.s__Installation_SiglaIni = installationdictionary.Value
 
                 p_globaldata.Paths.gisrootLocalpath = loSigLocal.GiSLocal.GisRootPath
                 GistCore.Logging.Writelog("[>>>MOD<<<].gisrootLocalpath: " + p_globaldata.Paths.gisrootLocalpath)
@@ -1060,11 +1060,11 @@ Public Module ServerPatching
             GistCore.Logging.Writelog("Save p_globaldata.Paths.gisrootLocalpath: " + p_GlobalData.Paths.gisrootLocalpath)
             Dim t_gisrootlocalpath As String = p_GlobalData.Paths.gisrootLocalpath
 
-            Dim serverdictionary As IDictionaryEnumerator = p_GlobalData.ActiveGIS.Installazioni.GetEnumerator
+            Dim installationdictionary As IDictionaryEnumerator = p_GlobalData.ActiveGIS.Installazioni.GetEnumerator
             Dim t_CloneFs As String = "N"
 
-            Do While serverdictionary.MoveNext
-                Dim loSigLocal As GisTypeLib.Structures.s__Installation_SiglaIni = serverdictionary.Value
+            Do While installationdictionary.MoveNext
+                Dim loSigLocal As GisTypeLib.Structures.s__Installation_SiglaIni = installationdictionary.Value
                 p_GlobalData.Paths.gisrootLocalpath = loSigLocal.GiSLocal.GisRootPath
                 GistCore.Logging.Writelog("[>>>MOD<<<].gisrootLocalpath: " + p_GlobalData.Paths.gisrootLocalpath)
 
